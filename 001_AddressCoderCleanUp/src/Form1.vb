@@ -14,7 +14,9 @@ Public Class Form1
             Dim sPath As String
             Try
                 sPath = AddBackslash(sKey.GetValue("AddressCoderPath", "").ToString)
-                My.Computer.FileSystem.DeleteFile(sPath + "*.tlb")
+                For Each sFile As String In My.Computer.FileSystem.GetFiles(sPath, FileIO.SearchOption.SearchTopLevelOnly, "*.tlb")
+                    My.Computer.FileSystem.DeleteFile(sFile)
+                Next
             Catch ex As Exception
 
             End Try
@@ -139,7 +141,7 @@ Public Class Form1
         End Try
 
         ' Closing from Load ends the run, and the form stays minimized throughout.
-        Me.Close()
+        Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
 
     End Sub
 

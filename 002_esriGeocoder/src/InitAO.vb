@@ -1,7 +1,7 @@
 Imports ESRI.ArcGIS
 Imports ESRI.ArcGIS.esriSystem
 
-Module InitAO
+Public Module InitAO
     ''' <summary>
     ''' Starts the engine and checks out the first product license that succeeds, trying Advanced,
     ''' Basic, Standard, then Engine. The resulting object is handed back to the caller through

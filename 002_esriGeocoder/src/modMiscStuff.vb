@@ -5,7 +5,7 @@ Imports Microsoft.Win32
 
 
 
-Module modMiscStuff
+Public Module modMiscStuff
 
 
     ''' <summary>

@@ -9,7 +9,7 @@ Imports ESRI.ArcGIS.Geodatabase
 
 
 
-Module modMiscStuff_AO
+Public Module modMiscStuff_AO
 
     ''' <summary>
     ''' Returns False with sSelectedDataset "" on cancel. Otherwise returns True with the selected
