@@ -20,6 +20,7 @@ Public Class Form1
             Catch ex As Exception
 
             End Try
+            sKey.Close()
 
             'Remove the data path
             sKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\WOW6432Node\Esri\Address Coder", False)
@@ -40,8 +41,8 @@ Public Class Form1
             Catch ex As Exception
 
             End Try
-            ' If the key at 18 was missing, sKey is Nothing and this throws, so the HKLM values
-            ' below are not deleted.
+            ' If the key at 13 was missing, sKey is Nothing and the first Close throws, so the HKLM
+            ' values below are not deleted.
             sKey.Close()
 
             sKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\ESRI\Address Coder", True)
@@ -75,7 +76,7 @@ Public Class Form1
             Catch ex As Exception
 
             End Try
-            sKey.DeleteSubKeyTree("Address Coder Install Progress")
+            sKey.DeleteSubKeyTree("Address Coder Install Progress", False)
             sKey.Close()
 
 
@@ -116,11 +117,9 @@ Public Class Form1
                 If FileExists(AddBackslash(sPath) + "bin\arcmap.exe") Then
                     'get version of BA
                     sKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\ESRI\BusinessAnalyst\GlobalProperties", False)
-                    sPath = AddBackslash(sKey.GetValue("CurrentVersion", "").ToString)
-                    ' This compares strings, and sPath carries the backslash AddBackslash
-                    ' appended, so a CurrentVersion of "10.1" becomes "10.1\", which sorts above
-                    ' "10.1".
-                    If sPath > "10.1" Then       'might be better to compare major.minor
+                    sPath = sKey.GetValue("CurrentVersion", "").ToString
+                    ' Compares major.minor, so only a version later than 10.1 sets the flag.
+                    If New Version(sPath) >= New Version(10, 2) Then
                         bRemoveBAKey = True
                     End If
                     sKey.Close()

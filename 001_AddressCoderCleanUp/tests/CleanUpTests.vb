@@ -48,16 +48,18 @@ Public Class CleanUpTests
         Assert.Empty(Registry.CurrentUser.OpenSubKey("SOFTWARE\ESRI").GetSubKeyNames())
     End Sub
 
-    <Fact>
-    Public Sub BusinessAnalystStaysWithArcGISInstalled()
+    <Theory>
+    <InlineData("10.2", True)>
+    <InlineData("10.1", False)>
+    Public Sub BusinessAnalystStaysWithArcGISInstalledWhenLaterThan10_1(sVersion As String, bKept As Boolean)
         Dim sArc = MakeDir("arc")
         File.WriteAllText(Path.Combine(MakeDir("arc", "bin"), "arcmap.exe"), "")
         SetValues(Registry.LocalMachine, "SOFTWARE\ESRI\ArcGIS", "RealVersion", "10.8.1", "InstallDir", sArc)
-        SetValues(Registry.LocalMachine, "SOFTWARE\ESRI\BusinessAnalyst\GlobalProperties", "CurrentVersion", "10.2")
+        SetValues(Registry.LocalMachine, "SOFTWARE\ESRI\BusinessAnalyst\GlobalProperties", "CurrentVersion", sVersion)
         SetValues(Registry.CurrentUser, "SOFTWARE\ESRI\BusinessAnalyst", "Version", "10.2")
 
         Application.Run(New AddressCoderCleanUp.Form1)
 
-        Assert.NotNull(Registry.CurrentUser.OpenSubKey("SOFTWARE\ESRI\BusinessAnalyst"))
+        Assert.Equal(bKept, Registry.CurrentUser.OpenSubKey("SOFTWARE\ESRI\BusinessAnalyst") IsNot Nothing)
     End Sub
 End Class

@@ -66,6 +66,7 @@ Public Module modMiscStuff
 
         ' get version
         GetArcGISVersion = regWinKey.GetValue("RealVersion", "")
+        regWinKey.Close()
         GetArcGISVersion = GetArcGISVersion.Substring(0, GetArcGISVersion.LastIndexOf("."))
 
     End Function
@@ -382,7 +383,8 @@ Public Module modMiscStuff
 
 
     Function RandomString(ByVal iNum As Integer) As String
-        Dim r As Random = New Random
+        ' Static, so calls made close together do not start from the same time-based seed.
+        Static r As Random = New Random
         Dim arrChar As Char() = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789_".ToCharArray()
         Dim I As Integer
         Dim Holder As String = ""
@@ -390,11 +392,11 @@ Public Module modMiscStuff
         For I = 1 To iNum
             If I = 1 Then
                 ' The upper bound of Next is exclusive, so the first character is always an
-                ' uppercase letter, A through Y.
-                Dim F As Integer = r.Next(0, 25)
+                ' uppercase letter, A through Z.
+                Dim F As Integer = r.Next(0, 26)
                 Holder = Holder & arrChar(F)
             Else
-                Dim F As Integer = r.Next(0, arrChar.Length - 1)
+                Dim F As Integer = r.Next(0, arrChar.Length)
                 Holder = Holder & arrChar(F)
             End If
         Next
@@ -486,6 +488,7 @@ Public Module modMiscStuff
         ' The path is PythonDir, then "ArcGIS", the architecture tag and the version. With b64Bit
         ' False the tag is omitted.
         GetPythonExe = AddBackslash(regWinKey.GetValue("PythonDir", "").ToString) & "ArcGIS" & sArchitecture & sVersion & "\python.exe"
+        regWinKey.Close()
         'C:\Python27\ArcGISx6410.5\python.exe
 
         If File_Exists(GetPythonExe) = False Then
@@ -506,6 +509,7 @@ Public Module modMiscStuff
 
         regWinKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\ESRI\Desktop" & sVersion, False)
         Dim sBin64 As String = AddBackslash(regWinKey.GetValue("InstallDir", "").ToString) & "bin64"
+        regWinKey.Close()
 
 
         ' PYTHONHOME=C:\Python27\ArcGISx6410.5

@@ -43,7 +43,7 @@ Public Class GeocoderTests
         Assert.True(IsUpper("AB1"))
         Assert.Equal(25, CalcPercent(1, 4))
         Assert.Equal(0, CalcPercent(1, 0))
-        Assert.Matches("^[A-Y][A-Za-z0-9_]{7}$", RandomString(8))
+        Assert.Matches("^[A-Z][A-Za-z0-9_]{7}$", RandomString(8))
     End Sub
 
     <Fact>
