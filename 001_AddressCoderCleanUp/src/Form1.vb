@@ -99,7 +99,7 @@ Public Class Form1
             ' Keeps the text before the last dot, e.g. "10.8.1" gives "10.8". A value with no dot
             ' throws here, leaving bRemoveBAKey False.
             sVersion = sVersion.Substring(0, sVersion.LastIndexOf("."))
-
+            sKey.Close()
 
             sKey = Registry.LocalMachine.OpenSubKey("Software\ESRI\ArcGIS", False)
             sPath = AddBackslash(sKey.GetValue("InstallDir", "").ToString)
@@ -107,6 +107,7 @@ Public Class Form1
             ' Falls back to the per-version key, e.g. "Desktop10.8".
             If Not FileExists(sPath & "bin\arcmap.exe") Then
                 'try desktop subkey
+                sKey.Close()
                 sKey = Registry.LocalMachine.OpenSubKey("Software\ESRI\Desktop" & sVersion, False)
                 sPath = AddBackslash(sKey.GetValue("InstallDir", "").ToString)
             End If
