@@ -41,8 +41,8 @@ Public Class Form1
             Catch ex As Exception
 
             End Try
-            ' If the key at 13 was missing, sKey is Nothing and the first Close throws, so the HKLM
-            ' values below are not deleted.
+            ' If the WOW6432Node Address Coder key was missing, sKey is Nothing and the first Close
+            ' throws, so the HKLM values below are not deleted.
             sKey.Close()
 
             sKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\ESRI\Address Coder", True)
@@ -157,12 +157,10 @@ Public Class Form1
     End Function
 
     Public Function FileExists(ByVal FName As String) As Boolean
-        Dim ret As Boolean = My.Computer.FileSystem.FileExists(FName)
-        Return ret
+        Return My.Computer.FileSystem.FileExists(FName)
     End Function
 
     Public Function DirExists(ByVal FName As String) As Boolean
-        Dim ret As Boolean = My.Computer.FileSystem.DirectoryExists(FName)
-        Return ret
+        Return My.Computer.FileSystem.DirectoryExists(FName)
     End Function
 End Class
