@@ -79,8 +79,6 @@ Public Module modMiscStuff
         Dim T As Date
         Dim start As DateTime = Now
 
-        start.AddSeconds(1.1574074074074073E-05)
-        start = Now
         start = start.AddSeconds(1.1574074074074073E-05)
         T = start.AddSeconds(dblSecs)
 
@@ -130,7 +128,7 @@ Public Module modMiscStuff
         ' "C:\d\x.gdb\" rather than "C:\d\x.gdb\fd\".
         If Get_DirName.ToUpper.Contains(".GDB") And Not Get_DirName.ToUpper.EndsWith(".GDB\") Then
             Dim sTmp As String = Get_DirName.Substring(0, Get_DirName.Length - 1)
-            Get_DirName = (Get_DirName(sTmp))
+            Get_DirName = Get_DirName(sTmp)
         End If
 
     End Function
@@ -200,7 +198,6 @@ Public Module modMiscStuff
     End Sub
 
     Public Sub Rename_Directory(ByVal sSource As String, ByVal sDest As String)
-        Dim sDir As String = sDest
         If Directory_Exists(sSource) = False Then
             Throw New Exception("Rename_Directory Failed, Directory " & sSource & " does not exist.")
         End If
@@ -208,7 +205,7 @@ Public Module modMiscStuff
         Try
             ' RenameDirectory accepts a new name only. A full path in sDest throws and is
             ' rewrapped below.
-            My.Computer.FileSystem.RenameDirectory(sSource, sDir)
+            My.Computer.FileSystem.RenameDirectory(sSource, sDest)
         Catch ex As Exception
             Throw New Exception("Rename_Directory Failed: " & ex.Message)
 
@@ -393,11 +390,9 @@ Public Module modMiscStuff
             If I = 1 Then
                 ' The upper bound of Next is exclusive, so the first character is always an
                 ' uppercase letter, A through Z.
-                Dim F As Integer = r.Next(0, 26)
-                Holder = Holder & arrChar(F)
+                Holder = Holder & arrChar(r.Next(0, 26))
             Else
-                Dim F As Integer = r.Next(0, arrChar.Length)
-                Holder = Holder & arrChar(F)
+                Holder = Holder & arrChar(r.Next(0, arrChar.Length))
             End If
         Next
         RandomString = Holder
