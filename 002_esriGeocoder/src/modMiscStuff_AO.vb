@@ -92,7 +92,7 @@ Public Module modMiscStuff_AO
             OpenFGDBTable = False
             ' With bThrowEx False the function only returns False, and the ByRef objects may
             ' already be partly set.
-            If bThrowEx Then Throw New Exception("OpenFGDBTable.OpenFromFile failed." & vbCrLf & vbCrLf & ex.Message.ToString)
+            If bThrowEx Then Throw New Exception("OpenFGDBTable.OpenFromFile failed." & vbCrLf & vbCrLf & ex.Message)
         End Try
 
     End Function
@@ -105,7 +105,7 @@ Public Module modMiscStuff_AO
             Marshal.ReleaseComObject(pWSF)
             Marshal.ReleaseComObject(pWS)
         Catch ex As Exception
-            Throw New Exception("CloseFGDBTable.Marshaling Failed" & vbCrLf & vbCrLf & ex.Message.ToString)
+            Throw New Exception("CloseFGDBTable.Marshaling Failed" & vbCrLf & vbCrLf & ex.Message)
         End Try
 
         pST = Nothing
@@ -130,7 +130,7 @@ Public Module modMiscStuff_AO
             ' for tool names https://pro.arcgis.com/en/pro-app/latest/tool-reference/data-management/create-file-geodatabase.htm
             dispGP.CreateFileGDB(Path.GetDirectoryName(sFGDB), Get_FileName(sFGDB))
         Catch ex As Exception
-            Throw New Exception(ex.Message.ToString + vbCrLf + vbCrLf + "CreateFGDB Error Message " + dispGP.GetMessages)
+            Throw New Exception(ex.Message + vbCrLf + vbCrLf + "CreateFGDB Error Message " + dispGP.GetMessages)
         End Try
 
 
