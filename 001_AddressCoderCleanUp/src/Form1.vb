@@ -20,10 +20,8 @@ Public Class Form1
             Catch ex As Exception
 
             End Try
-            sKey.Close()
 
             'Remove the data path
-            sKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\WOW6432Node\Esri\Address Coder", False)
             ' Each step has its own Try so one failure skips only that step.
             Try
                 sPath = AddBackslash(sKey.GetValue("AddressCoderPath", "").ToString)
@@ -41,7 +39,7 @@ Public Class Form1
             Catch ex As Exception
 
             End Try
-            ' If the WOW6432Node Address Coder key was missing, sKey is Nothing and the first Close
+            ' If the WOW6432Node Address Coder key was missing, sKey is Nothing and this Close
             ' throws, so the HKLM values below are not deleted.
             sKey.Close()
 
@@ -99,9 +97,7 @@ Public Class Form1
             ' Keeps the text before the last dot, e.g. "10.8.1" gives "10.8". A value with no dot
             ' throws here, leaving bRemoveBAKey False.
             sVersion = sVersion.Substring(0, sVersion.LastIndexOf("."))
-            sKey.Close()
 
-            sKey = Registry.LocalMachine.OpenSubKey("Software\ESRI\ArcGIS", False)
             sPath = AddBackslash(sKey.GetValue("InstallDir", "").ToString)
 
             ' Falls back to the per-version key, e.g. "Desktop10.8".
